@@ -11,7 +11,7 @@ Public Class VBWSCrud
     Inherits System.Web.Services.WebService
 
     Public Function GetConnectionString() As String
-        Return "Data Source=dbserver.example; Initial Catalog=Temp6; User Id=sa; Password=<password>; TrustServerCertificate=true;" ' Add your database credentials here
+        Return ConfigurationManager.ConnectionStrings("Temp6").ConnectionString ' Database and credentials: connectionStrings in Web.config
     End Function
 
 

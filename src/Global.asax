@@ -1,0 +1,1 @@
+<%@ Application Inherits="ProyectoCrudWSVB.Global_asax" %>

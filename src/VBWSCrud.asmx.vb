@@ -23,28 +23,29 @@ Public Class VBWSCrud
                 Try
                     Dim qy_nuevo = New SqlCommand
                     Dim queryString_nuevo As String
-                    Dim conn As New SqlConnection(GetConnectionString())
-                    conn.Open()
-                    queryString_nuevo =
-                        "INSERT INTO [dbo].[Alumnos] ([Matricula],[Nombre],[APaterno],[AMaterno],[RFC],[CURP],[Sexo],[clv_estado],[clv_municipio],[clv_localidad]) " &
-                        "VALUES(@matricula, @nombre, @aPaterno, @aMaterno, @rfc, @curp, @sexo, @clvEstado, @clvMunicipio, @clvLocalidad)"
+                    Using conn As New SqlConnection(GetConnectionString())
+                        conn.Open()
+                        queryString_nuevo =
+                            "INSERT INTO [dbo].[Alumnos] ([Matricula],[Nombre],[APaterno],[AMaterno],[RFC],[CURP],[Sexo],[clv_estado],[clv_municipio],[clv_localidad]) " &
+                            "VALUES(@matricula, @nombre, @aPaterno, @aMaterno, @rfc, @curp, @sexo, @clvEstado, @clvMunicipio, @clvLocalidad)"
 
-                    qy_nuevo.CommandText = queryString_nuevo
-                    qy_nuevo.Connection = conn
+                        qy_nuevo.CommandText = queryString_nuevo
+                        qy_nuevo.Connection = conn
 
-                    qy_nuevo.Parameters.AddWithValue("@matricula", Id)
-                    qy_nuevo.Parameters.AddWithValue("@nombre", Nombre)
-                    qy_nuevo.Parameters.AddWithValue("@aPaterno", Paterno)
-                    qy_nuevo.Parameters.AddWithValue("@aMaterno", Materno)
-                    qy_nuevo.Parameters.AddWithValue("@rfc", RFC)
-                    qy_nuevo.Parameters.AddWithValue("@curp", CURP)
-                    qy_nuevo.Parameters.AddWithValue("@sexo", Sexo)
-                    qy_nuevo.Parameters.AddWithValue("@clvEstado", clv_estado)
-                    qy_nuevo.Parameters.AddWithValue("@clvMunicipio", clv_municipio)
-                    qy_nuevo.Parameters.AddWithValue("@clvLocalidad", clv_localidad)
+                        qy_nuevo.Parameters.AddWithValue("@matricula", Id)
+                        qy_nuevo.Parameters.AddWithValue("@nombre", Nombre)
+                        qy_nuevo.Parameters.AddWithValue("@aPaterno", Paterno)
+                        qy_nuevo.Parameters.AddWithValue("@aMaterno", Materno)
+                        qy_nuevo.Parameters.AddWithValue("@rfc", RFC)
+                        qy_nuevo.Parameters.AddWithValue("@curp", CURP)
+                        qy_nuevo.Parameters.AddWithValue("@sexo", Sexo)
+                        qy_nuevo.Parameters.AddWithValue("@clvEstado", clv_estado)
+                        qy_nuevo.Parameters.AddWithValue("@clvMunicipio", clv_municipio)
+                        qy_nuevo.Parameters.AddWithValue("@clvLocalidad", clv_localidad)
 
-                    qy_nuevo.ExecuteNonQuery()
-                    conn.Close()
+                        qy_nuevo.ExecuteNonQuery()
+                        conn.Close()
+                    End Using
                 Catch ex As Exception
 
                 End Try
@@ -53,29 +54,30 @@ Public Class VBWSCrud
                     Dim qy_nuevo = New SqlCommand()
                     Dim queryString_nuevo As String
 
-                    Dim conn As New SqlConnection(GetConnectionString())
-                    conn.Open()
+                    Using conn As New SqlConnection(GetConnectionString())
+                        conn.Open()
 
-                    queryString_nuevo =
-                        "INSERT INTO [dbo].[Maestros] ([Nomina],[Nombre],[APaterno],[AMaterno],[RFC],[CURP],[Sexo],[clv_estado],[clv_municipio],[clv_localidad]) " &
-                        "VALUES(@nomina, @nombre, @aPaterno, @aMaterno, @rfc, @curp, @sexo, @clvEstado, @clvMunicipio, @clvLocalidad)"
+                        queryString_nuevo =
+                            "INSERT INTO [dbo].[Maestros] ([Nomina],[Nombre],[APaterno],[AMaterno],[RFC],[CURP],[Sexo],[clv_estado],[clv_municipio],[clv_localidad]) " &
+                            "VALUES(@nomina, @nombre, @aPaterno, @aMaterno, @rfc, @curp, @sexo, @clvEstado, @clvMunicipio, @clvLocalidad)"
 
-                    qy_nuevo.CommandText = queryString_nuevo
-                    qy_nuevo.Connection = conn
+                        qy_nuevo.CommandText = queryString_nuevo
+                        qy_nuevo.Connection = conn
 
-                    qy_nuevo.Parameters.AddWithValue("@nomina", Id)
-                    qy_nuevo.Parameters.AddWithValue("@nombre", Nombre)
-                    qy_nuevo.Parameters.AddWithValue("@aPaterno", Paterno)
-                    qy_nuevo.Parameters.AddWithValue("@aMaterno", Materno)
-                    qy_nuevo.Parameters.AddWithValue("@rfc", RFC)
-                    qy_nuevo.Parameters.AddWithValue("@curp", CURP)
-                    qy_nuevo.Parameters.AddWithValue("@sexo", Sexo)
-                    qy_nuevo.Parameters.AddWithValue("@clvEstado", clv_estado)
-                    qy_nuevo.Parameters.AddWithValue("@clvMunicipio", clv_municipio)
-                    qy_nuevo.Parameters.AddWithValue("@clvLocalidad", clv_localidad)
+                        qy_nuevo.Parameters.AddWithValue("@nomina", Id)
+                        qy_nuevo.Parameters.AddWithValue("@nombre", Nombre)
+                        qy_nuevo.Parameters.AddWithValue("@aPaterno", Paterno)
+                        qy_nuevo.Parameters.AddWithValue("@aMaterno", Materno)
+                        qy_nuevo.Parameters.AddWithValue("@rfc", RFC)
+                        qy_nuevo.Parameters.AddWithValue("@curp", CURP)
+                        qy_nuevo.Parameters.AddWithValue("@sexo", Sexo)
+                        qy_nuevo.Parameters.AddWithValue("@clvEstado", clv_estado)
+                        qy_nuevo.Parameters.AddWithValue("@clvMunicipio", clv_municipio)
+                        qy_nuevo.Parameters.AddWithValue("@clvLocalidad", clv_localidad)
 
-                    qy_nuevo.ExecuteNonQuery()
-                    conn.Close()
+                        qy_nuevo.ExecuteNonQuery()
+                        conn.Close()
+                    End Using
 
                 Catch ex As Exception
 
@@ -85,29 +87,30 @@ Public Class VBWSCrud
                 Try
                     Dim qy_nuevo = New SqlCommand()
                     Dim queryString_nuevo As String
-                    Dim conn As New SqlConnection(GetConnectionString())
-                    conn.Open()
+                    Using conn As New SqlConnection(GetConnectionString())
+                        conn.Open()
 
-                    queryString_nuevo =
-                        "INSERT INTO [dbo].[Directivos] ([Nomina],[Nombre],[APaterno],[AMaterno],[RFC],[CURP],[Sexo],[clv_estado],[clv_municipio],[clv_localidad]) " &
-                        "VALUES(@nomina, @nombre, @aPaterno, @aMaterno, @rfc, @curp, @sexo, @clvEstado, @clvMunicipio, @clvLocalidad)"
+                        queryString_nuevo =
+                            "INSERT INTO [dbo].[Directivos] ([Nomina],[Nombre],[APaterno],[AMaterno],[RFC],[CURP],[Sexo],[clv_estado],[clv_municipio],[clv_localidad]) " &
+                            "VALUES(@nomina, @nombre, @aPaterno, @aMaterno, @rfc, @curp, @sexo, @clvEstado, @clvMunicipio, @clvLocalidad)"
 
-                    qy_nuevo.CommandText = queryString_nuevo
-                    qy_nuevo.Connection = conn
+                        qy_nuevo.CommandText = queryString_nuevo
+                        qy_nuevo.Connection = conn
 
-                    qy_nuevo.Parameters.AddWithValue("@nomina", Id)
-                    qy_nuevo.Parameters.AddWithValue("@nombre", Nombre)
-                    qy_nuevo.Parameters.AddWithValue("@aPaterno", Paterno)
-                    qy_nuevo.Parameters.AddWithValue("@aMaterno", Materno)
-                    qy_nuevo.Parameters.AddWithValue("@rfc", RFC)
-                    qy_nuevo.Parameters.AddWithValue("@curp", CURP)
-                    qy_nuevo.Parameters.AddWithValue("@sexo", Sexo)
-                    qy_nuevo.Parameters.AddWithValue("@clvEstado", clv_estado)
-                    qy_nuevo.Parameters.AddWithValue("@clvMunicipio", clv_municipio)
-                    qy_nuevo.Parameters.AddWithValue("@clvLocalidad", clv_localidad)
+                        qy_nuevo.Parameters.AddWithValue("@nomina", Id)
+                        qy_nuevo.Parameters.AddWithValue("@nombre", Nombre)
+                        qy_nuevo.Parameters.AddWithValue("@aPaterno", Paterno)
+                        qy_nuevo.Parameters.AddWithValue("@aMaterno", Materno)
+                        qy_nuevo.Parameters.AddWithValue("@rfc", RFC)
+                        qy_nuevo.Parameters.AddWithValue("@curp", CURP)
+                        qy_nuevo.Parameters.AddWithValue("@sexo", Sexo)
+                        qy_nuevo.Parameters.AddWithValue("@clvEstado", clv_estado)
+                        qy_nuevo.Parameters.AddWithValue("@clvMunicipio", clv_municipio)
+                        qy_nuevo.Parameters.AddWithValue("@clvLocalidad", clv_localidad)
 
-                    qy_nuevo.ExecuteNonQuery()
-                    conn.Close()
+                        qy_nuevo.ExecuteNonQuery()
+                        conn.Close()
+                    End Using
 
                 Catch ex As Exception
 

@@ -47,7 +47,7 @@ Public Class VBWSCrud
                         conn.Close()
                     End Using
                 Catch ex As Exception
-
+                    Throw
                 End Try
             Case "Maestros"
                 Try
@@ -80,7 +80,7 @@ Public Class VBWSCrud
                     End Using
 
                 Catch ex As Exception
-
+                    Throw
                 End Try
 
             Case "Directivos"
@@ -113,8 +113,10 @@ Public Class VBWSCrud
                     End Using
 
                 Catch ex As Exception
-
+                    Throw
                 End Try
+            Case Else
+                Throw New ArgumentException("Tabla desconocida: " & Tabla, "Tabla")
         End Select
 
         Return "REGISTRO AGREGADO CON EXTITO"
@@ -144,6 +146,7 @@ Public Class VBWSCrud
                         End Using
                     End Using
                 Catch ex As Exception
+                    Throw
                 End Try
             Case "Maestros"
                 Try
@@ -166,6 +169,7 @@ Public Class VBWSCrud
                         End Using
                     End Using
                 Catch ex As Exception
+                    Throw
                 End Try
             Case "Directivos"
                 Try
@@ -188,7 +192,10 @@ Public Class VBWSCrud
                         End Using
                     End Using
                 Catch ex As Exception
+                    Throw
                 End Try
+            Case Else
+                Throw New ArgumentException("Tabla desconocida: " & Tabla, "Tabla")
         End Select
         Return "REGISTRO MODIFICADO CON EXITO"
     End Function
@@ -211,7 +218,7 @@ Public Class VBWSCrud
                     End Using
 
                 Catch ex As Exception
-
+                    Throw
                 End Try
             Case "Maestros"
                 Try
@@ -227,7 +234,7 @@ Public Class VBWSCrud
                     End Using
 
                 Catch ex As Exception
-
+                    Throw
                 End Try
             Case "Directivos"
                 Try
@@ -243,8 +250,10 @@ Public Class VBWSCrud
                     End Using
 
                 Catch ex As Exception
-
+                    Throw
                 End Try
+            Case Else
+                Throw New ArgumentException("Tabla desconocida: " & Tabla, "Tabla")
         End Select
 
         Return "REGISTRO ELIMINADO CON EXITO"

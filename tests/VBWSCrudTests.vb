@@ -7,12 +7,16 @@ Public Class VBWSCrudTests
     Private Const Servicio = "http://127.0.0.1:8080/VBWSCrud.asmx/"
     Private Shared ReadOnly Tablas As String() = {"Alumnos", "Maestros", "Directivos"}
 
-    Private Shared Function Llamar(metodo As String, campos As Dictionary(Of String, String)) As String
+    Private Shared Function Enviar(metodo As String, campos As Dictionary(Of String, String)) As HttpResponseMessage
         Using client As New HttpClient()
-            Dim respuesta = client.PostAsync(Servicio & metodo, New FormUrlEncodedContent(campos)).Result
-            respuesta.EnsureSuccessStatusCode()
-            Return respuesta.Content.ReadAsStringAsync().Result
+            Return client.PostAsync(Servicio & metodo, New FormUrlEncodedContent(campos)).Result
         End Using
+    End Function
+
+    Private Shared Function Llamar(metodo As String, campos As Dictionary(Of String, String)) As String
+        Dim respuesta = Enviar(metodo, campos)
+        respuesta.EnsureSuccessStatusCode()
+        Return respuesta.Content.ReadAsStringAsync().Result
     End Function
 
     Private Shared Function Campos(tabla As String, id As String, nombre As String, estado As Integer) As Dictionary(Of String, String)
@@ -51,6 +55,11 @@ Public Class VBWSCrudTests
             Dim id = NuevoId()
             Assert.Contains("REGISTRO AGREGADO CON EXTITO", Llamar("InsertarVB", Campos(tabla, id, "Ana", 9)))
             Assert.Equal(Esperado(id, "Ana", 9), Leer(tabla, id))
+            ' The same Id again: the database refuses it, and the caller is not told it was added.
+            Dim repetido = Enviar("InsertarVB", Campos(tabla, id, "Beatriz", 14))
+            Assert.False(repetido.IsSuccessStatusCode)
+            Assert.DoesNotContain("REGISTRO AGREGADO", repetido.Content.ReadAsStringAsync().Result)
+            Assert.Equal(Esperado(id, "Ana", 9), Leer(tabla, id))
         Next
     End Sub
 
@@ -81,7 +90,7 @@ Public Class VBWSCrudTests
     <Fact>
     Public Sub Una_Tabla_que_no_existe_no_escribe_nada()
         Dim id = NuevoId()
-        Llamar("InsertarVB", Campos("Alumno", id, "Ana", 9))
+        Enviar("InsertarVB", Campos("Alumno", id, "Ana", 9))
         For Each tabla In Tablas
             Assert.Null(Leer(tabla, id))
         Next
